@@ -2,10 +2,6 @@
 Partial Class Settings
 	Inherits System.Windows.Forms.Form
 
-	Public Sub New()
-		InitializeComponent()
-	End Sub
-
 	Private Sub InitializeComponent()
 		Me.txtServer = New System.Windows.Forms.TextBox
 		Me.txtDB = New System.Windows.Forms.TextBox

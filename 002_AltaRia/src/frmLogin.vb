@@ -14,7 +14,7 @@ Public Class frmLogin
     Dim WaitForLogin As Boolean = False
     Dim UserName As String = ""
     Dim Password As String = ""
-    Dim ServerIP As String = "203.0.113.10"
+    Dim ServerIP As String = My.Settings.ServerIP
     Dim Salt As String = "@_X(..x)-!~<"
 #End Region
 

@@ -67,6 +67,15 @@ Namespace My
                 Me("Token") = value
             End Set
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("203.0.113.10")>  _
+        Public ReadOnly Property ServerIP() As String
+            Get
+                Return CType(Me("ServerIP"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 
