@@ -39,9 +39,9 @@ Public Class ServerListener
 
 	Public Sub Disconnect()
 		If Listener Is Nothing Then Exit Sub
-		Listener.Stop()
-		Listener = Nothing
 		SyncLock Clients
+			Listener.Stop()
+			Listener = Nothing
 			For Each client As ServerClient In Clients
 				client.Disconnect()
 			Next
@@ -54,19 +54,20 @@ Public Class ServerListener
 		Try
 			Do
 				Dim client As New ServerClient(owner.AcceptSocket())
+				SyncLock Clients
+					Clients.Add(client)
+					If Listener IsNot owner Then client.Disconnect()
+				End SyncLock
 				Dim reader As New Thread(AddressOf Serve) With {.IsBackground = True}
 				reader.Start(client)
 			Loop
-		Catch ex As Exception
+		Catch ex As Exception When Not TypeOf ex Is ThreadAbortException
 			If Listener Is owner Then RaiseEvent ExceptionThrown(Me, ex)
 		End Try
 	End Sub
 
 	Private Sub Serve(ByVal state As Object)
 		Dim client As ServerClient = DirectCast(state, ServerClient)
-		SyncLock Clients
-			Clients.Add(client)
-		End SyncLock
 		RaiseEvent ClientStateChanged(Me, client, True)
 		Try
 			Dim reader As New BinaryReader(New NetworkStream(client.Socket))
@@ -74,12 +75,12 @@ Public Class ServerListener
 			While data IsNot Nothing
 				Try
 					RaiseEvent ClientReadPacket(Me, client, data)
-				Catch ex As Exception
+				Catch ex As Exception When Not TypeOf ex Is ThreadAbortException
 					RaiseEvent ClientExceptionThrown(Me, client, ex)
 				End Try
 				data = Pack.ReadFrame(reader)
 			End While
-		Catch ex As Exception
+		Catch ex As Exception When Not TypeOf ex Is ThreadAbortException
 			RaiseEvent ClientExceptionThrown(Me, client, ex)
 		End Try
 		client.Socket.Close()

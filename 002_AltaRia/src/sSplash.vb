@@ -9,7 +9,6 @@ Public Class sSplash
         ClientSize = BackgroundImage.Size
         FormBorderStyle = FormBorderStyle.None
         StartPosition = FormStartPosition.CenterScreen
-        Text = "AltaRia"
     End Sub
 
     Private Sub sSplash_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown
