@@ -32,6 +32,16 @@ Module Client
             Return output.Trim()
         End Using
     End Function
+
+    ''' <summary>The id of the program's visible window with that title, waited for up to 30 seconds.</summary>
+    Function WaitForWindow(program As Process, title As String) As String
+        For i As Integer = 1 To 300
+            Dim window As String = Xdotool("search --onlyvisible --name " & title)
+            If window <> "" OrElse program.HasExited Then Return window
+            Thread.Sleep(100)
+        Next
+        Return ""
+    End Function
 End Module
 
 <Collection("1 Offline")>
@@ -39,12 +49,7 @@ Public Class OfflineTests
     <Fact>
     Public Sub NoServerSaysOfflineAndEnds()
         Using program As Process = StartAltaRia()
-            Dim box As String = ""
-            For i As Integer = 1 To 300
-                box = Xdotool("search --onlyvisible --name ^AltaRia$")
-                If box <> "" OrElse program.HasExited Then Exit For
-                Thread.Sleep(100)
-            Next
+            Dim box As String = WaitForWindow(program, "^AltaRia$")
             Assert.NotEqual("", box)
             Xdotool("key --window " & box & " Return")
             Assert.True(program.WaitForExit(20000))
@@ -131,6 +136,18 @@ Public Class ClientTests
                 Raise(window.MenuBar, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, 30, 25, 0))
                 Assert.Equal(start + New Size(20, 15), window.Location)
             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ClosePanelEndsTheProgram()
+        StartServer()
+        Using program As Process = StartAltaRia()
+            Dim window As String = WaitForWindow(program, "^Lorlato.~.Login$")
+            Assert.NotEqual("", window)
+            Xdotool("mousemove --window " & window & " 286 40 click 1")
+            Assert.True(program.WaitForExit(20000))
+            Assert.Equal(0, program.ExitCode)
+        End Using
     End Sub
 
     <Fact>

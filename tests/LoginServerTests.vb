@@ -70,22 +70,26 @@ Public Class LoginServerTests
         Assert.All(File.ReadAllLines(cportsLog), Sub(line) Assert.Equal("/close * * 127.0.0.1 *", line))
     End Sub
 
+    ''' <summary>Enters a command as the user does, by Enter or by Send, and gives back what the log gained.</summary>
+    Private Function Command(text As String, byEnter As Boolean) As String
+        Return Run(Function()
+                       Dim start As Integer = Panel.msgLog.TextLength
+                       Panel.TextBox1.Text = text
+                       If byEnter Then Raise(Panel.TextBox1, "OnKeyDown", New KeyEventArgs(Keys.Enter)) Else Panel.Button3.PerformClick()
+                       Assert.Equal("", Panel.TextBox1.Text)
+                       Return Panel.msgLog.Text.Substring(start)
+                   End Function)
+    End Function
+
     <Fact>
     Public Sub Commands()
-        Dim Send = Function(command As String, byEnter As Boolean) Run(Function()
-                                                                           Dim start As Integer = Panel.msgLog.TextLength
-                                                                           Panel.TextBox1.Text = command
-                                                                           If byEnter Then Raise(Panel.TextBox1, "OnKeyDown", New KeyEventArgs(Keys.Enter)) Else Panel.Button3.PerformClick()
-                                                                           Assert.Equal("", Panel.TextBox1.Text)
-                                                                           Return Panel.msgLog.Text.Substring(start)
-                                                                       End Function)
-        Assert.StartsWith("Usage: " & Environment.NewLine & "/help - Prints all usable Commands", Send("/help", True))
-        Assert.Equal(" hello world " & Environment.NewLine, Send("/say hello world", False))
-        Assert.Equal("Login Port changed to: 37532" & Environment.NewLine, Send("/uc LoginPort 37532", True))
+        Assert.StartsWith("Usage: " & Environment.NewLine & "/help - Prints all usable Commands", Command("/help", True))
+        Assert.Equal(" hello world " & Environment.NewLine, Command("/say hello world", False))
+        Assert.Equal("Login Port changed to: 37532" & Environment.NewLine, Command("/uc LoginPort 37532", True))
         Assert.Equal(37532, LoginServer.My.Settings.SrvPort)
-        Send("/uc LoginPort 37531", True)
-        Assert.Equal("Use: /uc LoginPort <PORT>" & Environment.NewLine, Send("/uc Other 1", True))
-        Assert.StartsWith("Command not found", Send("/nothing", False))
+        Command("/uc LoginPort 37531", True)
+        Assert.Equal("Use: /uc LoginPort <PORT>" & Environment.NewLine, Command("/uc Other 1", True))
+        Assert.StartsWith("Command not found", Command("/nothing", False))
     End Sub
 
     <Fact>
