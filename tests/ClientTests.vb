@@ -20,8 +20,9 @@ Module Client
             End Sub)
     End Sub
 
-    ''' <summary>Runs AltaRia.exe as its users start it; the test's Xvfb display shows it.</summary>
+    ''' <summary>Runs AltaRia.exe as its users start it, dialing this machine (run.sh sets ServerIP).</summary>
     Function StartAltaRia() As Process
+        Assert.Contains("<value>127.0.0.1</value>", File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AltaRia.exe.config")))
         Return Process.Start(New ProcessStartInfo("mono", "AltaRia.exe") With {.UseShellExecute = False, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory})
     End Function
 
