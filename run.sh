@@ -22,6 +22,7 @@ test)
     bin=tests/bin/Debug/net48
     local_server $bin
     registry $PWD/$bin
+    rm -f $bin/timeban.txt
     dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll 001_LoginServer/sql/tAccounts.sql tests/accounts.sql &
     trap "kill $!" EXIT
     for i in $(seq 100); do (echo > /dev/tcp/127.0.0.1/1433) 2>/dev/null && break; sleep 0.2; done

@@ -103,6 +103,7 @@ Public Class ClientTests
         TryLogin("ivan", "secret")
         Assert.Matches("You where banned for 1[0-5] Seconds\.$", AnswerMessageBox(DialogResult.OK))
         Dim banTime As FieldInfo = GetType(frmLogin).GetField("BanTime", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Assert.True(WaitFor(Function() CInt(banTime.GetValue(Login())) > 0))
         Dim left As Integer = Run(Function() CInt(banTime.GetValue(Login())))
         Assert.InRange(left, 1, 15)
         Assert.True(WaitFor(Function() CInt(banTime.GetValue(Login())) < left))

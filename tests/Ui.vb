@@ -28,9 +28,12 @@ Module Ui
         Dim ready As New ManualResetEvent(False)
         Dim form As Form = Nothing
         Dim windowThread As New Thread(Sub()
-                                           form = New Form()
-                                           Dim handle As IntPtr = form.Handle
-                                           ready.Set()
+                                           Try
+                                               form = New Form()
+                                               Dim handle As IntPtr = form.Handle
+                                           Finally
+                                               ready.Set()
+                                           End Try
                                            Application.Run()
                                        End Sub) With {.IsBackground = True}
         windowThread.SetApartmentState(ApartmentState.STA)
