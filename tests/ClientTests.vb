@@ -20,12 +20,6 @@ Module Client
             End Sub)
     End Sub
 
-    ''' <summary>Runs AltaRia.exe as its users start it, dialing this machine (run.sh sets ServerIP).</summary>
-    Function StartAltaRia() As Process
-        Assert.Contains("<value>127.0.0.1</value>", File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AltaRia.exe.config")))
-        Return Process.Start(New ProcessStartInfo("mono", "AltaRia.exe") With {.UseShellExecute = False, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory})
-    End Function
-
     Function Xdotool(arguments As String) As String
         Using p As Process = Process.Start(New ProcessStartInfo("xdotool", arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
             Dim output As String = p.StandardOutput.ReadToEnd()
@@ -34,28 +28,33 @@ Module Client
         End Using
     End Function
 
-    ''' <summary>The id of the program's visible window with that title, waited for up to 30 seconds.</summary>
-    Function WaitForWindow(program As Process, title As String) As String
-        For i As Integer = 1 To 300
-            Dim window As String = Xdotool("search --onlyvisible --name " & title)
-            If window <> "" OrElse program.HasExited Then Return window
-            Thread.Sleep(100)
-        Next
-        Return ""
-    End Function
+    ''' <summary>
+    ''' Runs AltaRia.exe as its users start it, dialing this machine (run.sh sets ServerIP), waits up
+    ''' to 30 seconds for its visible window with that title, acts on it with xdotool ({0} is the
+    ''' window) and expects the program to end.
+    ''' </summary>
+    Sub AltaRiaEndsAfter(title As String, action As String)
+        Assert.Contains("<value>127.0.0.1</value>", File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AltaRia.exe.config")))
+        Using program As Process = Process.Start(New ProcessStartInfo("mono", "AltaRia.exe") With {.UseShellExecute = False, .WorkingDirectory = AppDomain.CurrentDomain.BaseDirectory})
+            Dim window As String = ""
+            For i As Integer = 1 To 300
+                window = Xdotool("search --onlyvisible --name " & title)
+                If window <> "" OrElse program.HasExited Then Exit For
+                Thread.Sleep(100)
+            Next
+            Assert.NotEqual("", window)
+            Xdotool(String.Format(action, window))
+            Assert.True(program.WaitForExit(20000))
+            Assert.Equal(0, program.ExitCode)
+        End Using
+    End Sub
 End Module
 
 <Collection("1 Offline")>
 Public Class OfflineTests
     <Fact>
     Public Sub NoServerSaysOfflineAndEnds()
-        Using program As Process = StartAltaRia()
-            Dim box As String = WaitForWindow(program, "^AltaRia$")
-            Assert.NotEqual("", box)
-            Xdotool("key --window " & box & " Return")
-            Assert.True(program.WaitForExit(20000))
-            Assert.Equal(0, program.ExitCode)
-        End Using
+        AltaRiaEndsAfter("^AltaRia$", "key --window {0} Return")
     End Sub
 End Class
 
@@ -143,13 +142,7 @@ Public Class ClientTests
     <Fact>
     Public Sub ClosePanelEndsTheProgram()
         StartServer()
-        Using program As Process = StartAltaRia()
-            Dim window As String = WaitForWindow(program, "^Lorlato.~.Login$")
-            Assert.NotEqual("", window)
-            Xdotool("mousemove --window " & window & " 286 40 click 1")
-            Assert.True(program.WaitForExit(20000))
-            Assert.Equal(0, program.ExitCode)
-        End Using
+        AltaRiaEndsAfter("^Lorlato.~.Login$", "mousemove --window {0} 286 40 click 1")
     End Sub
 
     <Fact>
