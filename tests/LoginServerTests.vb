@@ -89,6 +89,9 @@ Public Class LoginServerTests
         Assert.Equal(37532, LoginServer.My.Settings.SrvPort)
         Command("/uc LoginPort 37531", True)
         Assert.Equal("Use: /uc LoginPort <PORT>" & Environment.NewLine, Command("/uc Other 1", True))
+        Assert.Equal("Use: /uc LoginPort <PORT>" & Environment.NewLine, Command("/uc", True))
+        Assert.Equal("", Command("/uc LoginPort abc", True))
+        Assert.Equal(37531, LoginServer.My.Settings.SrvPort)
         Assert.StartsWith("Command not found", Command("/nothing", False))
     End Sub
 

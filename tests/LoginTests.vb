@@ -38,7 +38,7 @@ Public Class LoginTests
     <Theory>
     <InlineData("nobody", 3, "Invalid Username or Password")>
     <InlineData("dave", 4, "Your Account is currently banned!")>
-    <InlineData("eve", 4, "Please Validate your Account!")>
+    <InlineData("eve", 5, "Please Validate your Account!")>
     Public Sub AccountStateAnswers(user As String, header As Byte, message As String)
         Assert.Equal(New Object() {header, message}, New Session().Ask(CByte(0), user, Secret))
     End Sub

@@ -68,8 +68,7 @@ Public Class LoginServer
 			Return 0
 		End If
 
-		Dim r As IO.StreamReader
-		r = File.OpenText(BannedUsersList)
+		Using r As IO.StreamReader = File.OpenText(BannedUsersList)
 		Dim item As String
 		While (r.Peek() <> -1)
 			item = r.ReadLine()
@@ -86,7 +85,7 @@ Public Class LoginServer
 				ard.Add(item)
 			End If
 		End While
-		r.Close()
+		End Using
 
 		If IO.File.Exists(BannedUsersList) Then
 			IO.File.Delete(BannedUsersList)
@@ -145,7 +144,7 @@ Public Class LoginServer
 	End Sub
 
 	Private Sub SendValidatingPacket(ByVal client As ServerClient)
-		SendToClient(client, CByte(PacketHeader.Banned), "Please Validate your Account!")
+		SendToClient(client, CByte(PacketHeader.Validating), "Please Validate your Account!")
 	End Sub
 
 	Private Sub SendChangePWPacket(ByVal client As ServerClient, ByVal s As String)
@@ -340,7 +339,7 @@ Public Class LoginServer
 				Dim IsBanItem As Boolean = False
 				Dim ep As System.Net.IPEndPoint = client.EndPoint
 				For Each IP As String In BannedIPs
-					If IP.Contains(ep.Address.ToString) Then
+					If IP = ep.Address.ToString Then
 						IsBanItem = True
 					End If
 				Next
@@ -370,7 +369,7 @@ Public Class LoginServer
 		Dim x As Integer = 1
 		For x = 1 To 8
 			'Select a random char ... substring it ...and add it to the StringBuilder
-			Dim i As Integer = r.Next(0, 35)
+			Dim i As Integer = r.Next(0, allowed.Length)
 			sb.Append(allowed.Substring(i, 1))
 		Next
 		Return sb.ToString
@@ -505,11 +504,11 @@ Public Class LoginServer
 
 	Private Sub UpdateConfig(ByVal Str As String())
 		Str(0) = ""
-		Dim wtf As String = Str(1)
+		Dim wtf As String = If(Str.Length > 1, Str(1), "")
 
 		Select Case wtf
 			Case "LoginPort"
-				If Str(2) Then
+				If Str.Length > 2 AndAlso Integer.TryParse(Str(2), Nothing) AndAlso Str(2) Then
 					My.Settings.SrvPort = Str(2)
 					My.Settings.Save()
 					Me.Enabled = True
