@@ -60,7 +60,7 @@ Public Class LoginServer
 	End Sub
 
 	Private Function _UserIsTimeBanned(ByVal Username As String) As Integer
-		Dim ard As New ArrayList()
+		Dim KeptItems As New ArrayList()
 		Dim TimeLeft As Integer = 0
 		Dim CurrentTime As DateTime = DateTime.Now
 
@@ -77,12 +77,12 @@ Public Class LoginServer
 				Dim Diff As TimeSpan = Unbantime.Subtract(CurrentTime)
 				If Diff.Seconds > 0 Then
 					TimeLeft = Diff.Seconds
-					ard.Add(item)
+					KeptItems.Add(item)
 				Else
 					TimeLeft = 0
 				End If
 			Else
-				ard.Add(item)
+				KeptItems.Add(item)
 			End If
 		End While
 		End Using
@@ -91,7 +91,7 @@ Public Class LoginServer
 			IO.File.Delete(BannedUsersList)
 		End If
 		Dim Ft As New IO.StreamWriter(BannedUsersList, True)
-		For Each sItem As String In ard
+		For Each sItem As String In KeptItems
 			Ft.WriteLine(sItem)
 		Next sItem
 		Ft.Flush()
@@ -131,8 +131,8 @@ Public Class LoginServer
 		End If
 	End Sub
 
-	Private Sub SendTimeBannedPacket(ByVal client As ServerClient, ByVal Timex As Integer)
-		SendToClient(client, CByte(PacketHeader.TimeBanned), Timex)
+	Private Sub SendTimeBannedPacket(ByVal client As ServerClient, ByVal Seconds As Integer)
+		SendToClient(client, CByte(PacketHeader.TimeBanned), Seconds)
 	End Sub
 
 	Private Sub SendInvalidPacket(ByVal client As ServerClient)
@@ -172,12 +172,12 @@ Public Class LoginServer
 		Dim NewPW As String = AddSlashes(DirectCast(values(3), String))
 		Dim UserPW As String = ""
 
-		Dim MysqlConn As String = "Server=" & My.Settings.Server & ";Database=" & My.Settings.DB & ";User=" & My.Settings.User & ";Pwd=" & My.Settings.Pass & ";"
-		Using SqlConnection As New SqlConnection(MysqlConn)
+		Dim ConnString As String = "Server=" & My.Settings.Server & ";Database=" & My.Settings.DB & ";User=" & My.Settings.User & ";Pwd=" & My.Settings.Pass & ";"
+		Using SqlConnection As New SqlConnection(ConnString)
 
-			Dim MysqlCmd As String = "SELECT sUserPass FROM tAccounts where sUsername = @Username"
+			Dim SelectCmd As String = "SELECT sUserPass FROM tAccounts where sUsername = @Username"
 
-			Dim cmdCheckUser As New SqlCommand(MysqlCmd)
+			Dim cmdCheckUser As New SqlCommand(SelectCmd)
 			cmdCheckUser.Parameters.AddWithValue("@Username", UserName)
 			cmdCheckUser.CommandType = CommandType.Text
 			cmdCheckUser.Connection = SqlConnection
@@ -240,12 +240,12 @@ Public Class LoginServer
 		Dim UserPW As String = ""
 		Dim UserAuth As String
 
-		Dim MysqlConn As String = "Server=" & My.Settings.Server & ";Database=" & My.Settings.DB & ";User=" & My.Settings.User & ";Pwd=" & My.Settings.Pass & ";"
-		Using SqlConnection As New SqlConnection(MysqlConn)
+		Dim ConnString As String = "Server=" & My.Settings.Server & ";Database=" & My.Settings.DB & ";User=" & My.Settings.User & ";Pwd=" & My.Settings.Pass & ";"
+		Using SqlConnection As New SqlConnection(ConnString)
 
-			Dim MysqlCmd As String = "SELECT nEMID, sUserPass, nAuthID, nStatus FROM tAccounts where sUsername = @Username"
+			Dim SelectCmd As String = "SELECT nEMID, sUserPass, nAuthID, nStatus FROM tAccounts where sUsername = @Username"
 
-			Dim cmdCheckUser As New SqlCommand(MysqlCmd)
+			Dim cmdCheckUser As New SqlCommand(SelectCmd)
 			cmdCheckUser.Parameters.AddWithValue("@Username", Username)
 			cmdCheckUser.CommandType = CommandType.Text
 			cmdCheckUser.Connection = SqlConnection
@@ -260,7 +260,7 @@ Public Class LoginServer
 				UserAuth = drResults("nAuthID").ToString
 				Dim UserStatus As String = drResults("nStatus").ToString
 			Else
-				LogMessage("No Record found: {0}", Username.ToString)
+				LogMessage("No Record found: {0}", Username)
 				SendInvalidPacket(client)
 				SqlConnection.Close()
 				SqlConnection.Dispose()
@@ -308,7 +308,7 @@ Public Class LoginServer
 		End If
 	End Sub
 
-	Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+	Private Sub LoginServer_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 		Dim cleanup As New Thread(AddressOf _Clear)
 		cleanup.IsBackground = True
 		cleanup.Start()
@@ -350,7 +350,7 @@ Public Class LoginServer
 				Else
 					BannedIPs.Add(ep.Address.ToString)
 					Dim BanKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\services\SharedAccess\Parameters\FirewallPolicy\FirewallRules", True)
-					BanKey.SetValue("LOGINSERVERBAN_" & ep.Address.ToString & "#" & GeneratePassword().ToString, "v2.10|Action=Block|Active=TRUE|Dir=In|RA4=" & ep.Address.ToString & "|Name=LOGINSERVERBAN_" & ep.Address.ToString & "#" & GeneratePassword().ToString & "|")
+					BanKey.SetValue("LOGINSERVERBAN_" & ep.Address.ToString & "#" & GeneratePassword(), "v2.10|Action=Block|Active=TRUE|Dir=In|RA4=" & ep.Address.ToString & "|Name=LOGINSERVERBAN_" & ep.Address.ToString & "#" & GeneratePassword() & "|")
 					BanKey.Close()
 					Shell(Application.StartupPath & "\cports" & " " & "/close" & " " & "*" & " " & "*" & " " & ep.Address.ToString & " " & "*", AppWinStyle.MinimizedFocus)
 					client.Disconnect()
@@ -504,9 +504,9 @@ Public Class LoginServer
 
 	Private Sub UpdateConfig(ByVal Str As String())
 		Str(0) = ""
-		Dim wtf As String = If(Str.Length > 1, Str(1), "")
+		Dim ConfigName As String = If(Str.Length > 1, Str(1), "")
 
-		Select Case wtf
+		Select Case ConfigName
 			Case "LoginPort"
 				If Str.Length > 2 AndAlso Integer.TryParse(Str(2), Nothing) AndAlso Str(2) Then
 					My.Settings.SrvPort = Str(2)
